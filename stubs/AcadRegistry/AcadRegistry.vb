@@ -13,6 +13,8 @@ Public Module AcadRegistry
     Public Const Profile As String = "\Profiles\<<Unnamed Profile>>"
     ' A folder of another program, on the same search lists as the add-on's.
     Public Const OtherFolder As String = "/opt/OtherApp/Support"
+    ' The menu's user data that AutoCAD writes under the application data folder.
+    Public ReadOnly UserData As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "daldeRo", "5D.AutoCAD.Tools")
 
     ' Release, product key and ProductName; R17.2 lies below the releases the configurator lists.
     Public ReadOnly Products As String(,) = {
@@ -50,11 +52,8 @@ Public Module AcadRegistry
         End Using
         Directory.CreateDirectory(location & "Support")
         File.WriteAllText(location & "Support" & Path.DirectorySeparatorChar & "5DTools.mnr", "")
-
-        ' The menu's user data that AutoCAD writes under the application data folder.
-        Dim userData As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "daldeRo", "5D.AutoCAD.Tools")
-        Directory.CreateDirectory(userData)
-        File.WriteAllText(Path.Combine(userData, "5DTools.mnr"), "")
+        Directory.CreateDirectory(UserData)
+        File.WriteAllText(Path.Combine(UserData, "5DTools.mnr"), "")
         Return location
     End Function
 
