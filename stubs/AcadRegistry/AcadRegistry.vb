@@ -51,7 +51,7 @@ Public Module AcadRegistry
             addOn.SetValue("Location", location)
         End Using
         Directory.CreateDirectory(location & "Support")
-        File.WriteAllText(location & "Support" & Path.DirectorySeparatorChar & "5DTools.mnr", "")
+        File.WriteAllText(Path.Combine(location & "Support", "5DTools.mnr"), "")
         Directory.CreateDirectory(UserData)
         File.WriteAllText(Path.Combine(UserData, "5DTools.mnr"), "")
         Return location
