@@ -11,13 +11,13 @@ Public Class RegistryFuncs
     Declare Function RegOpenKeyEx Lib "advapi32.dll" Alias _
         "RegOpenKeyExA" (ByVal hKey As Long, ByVal lpSubKey As String, _
         ByVal ulOptions As Long, ByVal samDesired As Long, _
-        ByVal phkResult As Long) As Long
+        ByRef phkResult As Long) As Long
 
     Declare Function RegQueryValueEx Lib "advapi32.dll" Alias _
         "RegQueryValueExA" (ByVal hKey As Long, _
         ByVal lpValueName As String, ByVal lpReserved As Long, _
-        ByVal lpType As Long, ByVal lpData As Object, _
-        ByVal lpcbData As Long) As Long
+        ByVal lpType As Long, ByRef lpData As String, _
+        ByRef lpcbData As Long) As Long
 
     ''' <summary>
     ''' Returns the value under HKLM\Software\pSubKey, or Nothing when no key is found. In a 64-bit
@@ -33,6 +33,7 @@ Public Class RegistryFuncs
             tmpRegKey = Registry.LocalMachine.OpenSubKey("Software\\" & pSubKey, False)
             If Not tmpRegKey Is Nothing Then
                 ret = CStr(tmpRegKey.GetValue(pValuename))
+                tmpRegKey.Close()
                 Return ret
             End If
         ElseIf IntPtr.Size = 8 Then
@@ -47,10 +48,11 @@ Public Class RegistryFuncs
                     lpcbData = 1024
 
                     ' &H80000002 is HKEY_LOCAL_MACHINE; &H20219 is KEY_READ plus KEY_WOW64_32KEY.
-                    If RegOpenKeyEx(&H80000002, pSubKey, 0&, &H20219%, hKey) Then
+                    If RegOpenKeyEx(&H80000002, "Software\\" & pSubKey, 0&, &H20219%, hKey) = 0 Then
                         If hKey Then
-                            If RegQueryValueEx(hKey, pValuename, 0&, 0&, lpData, lpcbData) Then
+                            If RegQueryValueEx(hKey, pValuename, 0&, 0&, lpData, lpcbData) = 0 Then
                                 ret = Microsoft.VisualBasic.Left$(lpData, InStr(lpData, Chr(0)) - 1)
+                                RegCloseKey(hKey)
                                 Return ret
                             End If
                         End If
@@ -63,6 +65,7 @@ Public Class RegistryFuncs
                     tmpRegKey = Registry.LocalMachine.OpenSubKey("Software\\Wow6432Node\\" & pSubKey, False)
                     If Not tmpRegKey Is Nothing Then
                         ret = CStr(tmpRegKey.GetValue(pValuename))
+                        tmpRegKey.Close()
                         Return ret
                     End If
                 End If
@@ -72,6 +75,7 @@ Public Class RegistryFuncs
                 tmpRegKey = Registry.LocalMachine.OpenSubKey("Software\\" & pSubKey, False)
                 If Not tmpRegKey Is Nothing Then
                     ret = CStr(tmpRegKey.GetValue(pValuename))
+                    tmpRegKey.Close()
                     Return ret
                 End If
             End If
