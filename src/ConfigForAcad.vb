@@ -332,6 +332,7 @@ Public Module ConfigForAcad
                 Dim TrustedNode As String = CStr(VariablesKey.GetValue("TRUSTEDPATHS"))
                 Dim TrustedItems As String() = Split(TrustedNode, ";", , CompareMethod.Text)
                 Dim CurrentPath As String
+                RemoveTrusted = False
                 ' Rebuilds the list without the folder and without empty entries, so
                 ' "A;;folder;B;" becomes "A;B". Matching ignores case under Option Compare Text.
                 Dim NewNode As String = ""
@@ -406,6 +407,7 @@ Public Module ConfigForAcad
                 Dim SearchNode As String = CStr(VariablesKey.GetValue("ACAD"))
                 Dim SearchItems As String() = Split(SearchNode, ";", , CompareMethod.Text)
                 Dim CurrentPath As String
+                RemoveTrusted = False
                 Dim NewNode As String = ""
                 For Each CurrentPath In SearchItems
                     If CurrentPath = folder Then
