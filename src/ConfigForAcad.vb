@@ -183,6 +183,7 @@ Public Module ConfigForAcad
                             ' A release counts as configured when its Applications\5DTools key
                             ' exists in LocalMachine.
                             Dim isconfigured As Boolean = Not appnamekey Is Nothing
+                            If isconfigured Then appnamekey.Close()
                             Dim appstruct As New acApp
 
                             appstruct.name = name
@@ -193,7 +194,9 @@ Public Module ConfigForAcad
 
                             myAcApps.Add(appstruct)
                         End If
+                        cmplkey.Close()
                     Next
+                    releasekey.Close()
                 End If
 
 
@@ -329,10 +332,10 @@ Public Module ConfigForAcad
         For Each CurrentProfile In Profiles
             VariablesKey = Registry.CurrentUser.OpenSubKey(String.Concat(AppPath, "\\Profiles\\", CurrentProfile, "\\Variables"), RegistryKeyPermissionCheck.ReadWriteSubTree)
             If Not VariablesKey Is Nothing Then
+                RemoveTrusted = False
                 Dim TrustedNode As String = CStr(VariablesKey.GetValue("TRUSTEDPATHS"))
                 Dim TrustedItems As String() = Split(TrustedNode, ";", , CompareMethod.Text)
                 Dim CurrentPath As String
-                RemoveTrusted = False
                 ' Rebuilds the list without the folder and without empty entries, so
                 ' "A;;folder;B;" becomes "A;B". Matching ignores case under Option Compare Text.
                 Dim NewNode As String = ""
@@ -404,10 +407,10 @@ Public Module ConfigForAcad
         For Each CurrentProfile In Profiles
             VariablesKey = Registry.CurrentUser.OpenSubKey(String.Concat(AppPath, "\\Profiles\\", CurrentProfile, "\\General"), RegistryKeyPermissionCheck.ReadWriteSubTree)
             If Not VariablesKey Is Nothing Then
+                RemoveTrusted = False
                 Dim SearchNode As String = CStr(VariablesKey.GetValue("ACAD"))
                 Dim SearchItems As String() = Split(SearchNode, ";", , CompareMethod.Text)
                 Dim CurrentPath As String
-                RemoveTrusted = False
                 Dim NewNode As String = ""
                 For Each CurrentPath In SearchItems
                     If CurrentPath = folder Then
@@ -617,6 +620,9 @@ Public Module ConfigForAcad
             For Each command As String In commands
                 CmdListKey.SetValue(command, command, RegistryValueKind.String)
             Next
+            CmdListKey.Close()
+            mineKey.Close()
+            AppKey.Close()
         End If
 
     End Function
