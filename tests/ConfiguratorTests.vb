@@ -153,7 +153,7 @@ Public Class ConfiguratorTests
         End Using
     End Sub
 
-    ' The program leaves its registry keys open, and Mono keeps them, and the default instance of
+    ' The program leaves some of its registry keys open, and Mono keeps them, and the default instance of
     ' the form, for as long as the AppDomain lives; unloading it writes them out.
     Private Shared Function InOwnDomain(ByVal body As CrossAppDomainDelegate, Optional ByVal button As String = Nothing, Optional ByVal checked As String() = Nothing) As Outcome
         Dim domain As AppDomain = AppDomain.CreateDomain("program", Nothing, AppDomain.CurrentDomain.SetupInformation)
