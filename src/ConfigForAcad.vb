@@ -158,22 +158,22 @@ Public Module ConfigForAcad
         'Go throug each installed release
         If Not installedreleases Is Nothing Then
 
-            For Each isrel As String In installedreleases
+            For Each installedrelease As String In installedreleases
 
                 ' Option Compare Text makes this a case-insensitive string comparison, not a
                 ' numeric one; it is read character by character, so "R19.1" passes because "9"
                 ' sorts after "8".
-                If isrel >= "R18.0" Then
+                If installedrelease >= "R18.0" Then
 
-                    Dim releasekey As RegistryKey = Registry.LocalMachine.OpenSubKey(acadpath & "\\" & isrel)
-                    Dim configrelkeys As String() = releasekey.GetSubKeyNames
+                    Dim releasekey As RegistryKey = Registry.LocalMachine.OpenSubKey(acadpath & "\\" & installedrelease)
+                    Dim productkeys As String() = releasekey.GetSubKeyNames
 
-                    For Each cmpl As String In configrelkeys
+                    For Each product As String In productkeys
 
-                        Dim langpath As String = acadpath & "\\" & isrel & "\\" & cmpl
+                        Dim langpath As String = acadpath & "\\" & installedrelease & "\\" & product
 
-                        Dim cmplkey As RegistryKey = Registry.LocalMachine.OpenSubKey(langpath)
-                        Dim name As Object = cmplkey.GetValue("ProductName")
+                        Dim productkey As RegistryKey = Registry.LocalMachine.OpenSubKey(langpath)
+                        Dim name As Object = productkey.GetValue("ProductName")
 
                         ' Subkeys without a ProductName value are not product installs and are
                         ' skipped.
@@ -187,14 +187,14 @@ Public Module ConfigForAcad
                             Dim appstruct As New acApp
 
                             appstruct.name = name
-                            appstruct.release = isrel
+                            appstruct.release = installedrelease
                             appstruct.bit = bit
                             appstruct.regpath = langpath
                             appstruct.isConfigured = isconfigured
 
                             myAcApps.Add(appstruct)
                         End If
-                        cmplkey.Close()
+                        productkey.Close()
                     Next
                     releasekey.Close()
                 End If
