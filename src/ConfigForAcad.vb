@@ -212,9 +212,9 @@ Public Module ConfigForAcad
         ' Takes the two digits after the leading "R"; for release "R19.1" this gives "19", so the
         ' loader becomes "5DAcadTools19.dll".
         Dim Release As String = Mid(a.release, 2, 2)
-        Dim fi As String
-        Dim menus As String()
-        Dim sheetset As String()
+        Dim loaderfile As String
+        Dim commands As String()
+        Dim sheetsetcommands As String()
         Dim installdir As String
 
 
@@ -227,11 +227,11 @@ Public Module ConfigForAcad
         End If
 
         'Regsitrera commands
-        fi = String.Concat( _
+        loaderfile = String.Concat( _
             installdir, "Bin", _
             Path.DirectorySeparatorChar, _
             "5DAcadTools", Release, ".dll")
-        menus = New String() {"5DMENU", "5DHELP", "5DLANGUAGE", "5DABOUT", "5DUPDATE", _
+        commands = New String() {"5DMENU", "5DHELP", "5DLANGUAGE", "5DABOUT", "5DUPDATE", _
             "5DLOAD", "-5DLOAD", _
             "5DBLOCK", "-5DBLOCK", _
             "5DEQUIP", "-5DEQUIP", _
@@ -241,15 +241,15 @@ Public Module ConfigForAcad
             "5DEXPORT"}
         ' Registers the main command module; the sheet set module below is registered under its
         ' own key so each can be removed separately.
-        RegisterCommands(a.regpath, "5DTools", "5D.AutoCAD.Tools - Command Module", fi, menus)
+        RegisterCommands(a.regpath, "5DTools", "5D.AutoCAD.Tools - Command Module", loaderfile, commands)
 
         'Registrera commands för sheetset
-        fi = String.Concat( _
+        loaderfile = String.Concat( _
             installdir, "Bin", _
             Path.DirectorySeparatorChar, _
             "5DAcadSheetSet", Release, ".dll")
-        sheetset = New String() {"5DSHEETSET"}
-        RegisterCommands(a.regpath, "5DToolsSheetSet", "5D.AutoCAD.Tools - SheetSet Command Module", fi, sheetset)
+        sheetsetcommands = New String() {"5DSHEETSET"}
+        RegisterCommands(a.regpath, "5DToolsSheetSet", "5D.AutoCAD.Tools - SheetSet Command Module", loaderfile, sheetsetcommands)
 
         'Remove old mnr file
         RemoveMnrFile()
