@@ -292,22 +292,22 @@ Public Module ConfigForAcad
 
         Dim CurrentProfile As String
         Dim VariablesKey As RegistryKey
-        Dim AllowTrusted As Boolean
+        Dim FolderListed As Boolean
 
         For Each CurrentProfile In Profiles
             VariablesKey = Registry.CurrentUser.OpenSubKey(String.Concat(AppPath, "\\Profiles\\", CurrentProfile, "\\Variables"), RegistryKeyPermissionCheck.ReadWriteSubTree)
             If Not VariablesKey Is Nothing Then
-                AllowTrusted = False
+                FolderListed = False
                 Dim TrustedNode As String = CStr(VariablesKey.GetValue("TRUSTEDPATHS"))
                 ' A missing TRUSTEDPATHS value converts to an empty string, which still splits
                 ' into one empty item, so the loop runs safely.
                 Dim TrustedItems As String() = Split(TrustedNode, ";", , CompareMethod.Text)
                 Dim CurrentPath As String
                 For Each CurrentPath In TrustedItems
-                    If CurrentPath = folder Then AllowTrusted = True
+                    If CurrentPath = folder Then FolderListed = True
                 Next
 
-                If Not AllowTrusted Then
+                If Not FolderListed Then
                     ' Adds a separator only when one is missing; an empty value becomes ";folder".
                     If Right(TrustedNode, 1) <> ";" Then TrustedNode = TrustedNode & ";"
                     TrustedNode = TrustedNode & folder
@@ -327,12 +327,12 @@ Public Module ConfigForAcad
 
         Dim CurrentProfile As String
         Dim VariablesKey As RegistryKey
-        Dim RemoveTrusted As Boolean
+        Dim RemoveFolder As Boolean
 
         For Each CurrentProfile In Profiles
             VariablesKey = Registry.CurrentUser.OpenSubKey(String.Concat(AppPath, "\\Profiles\\", CurrentProfile, "\\Variables"), RegistryKeyPermissionCheck.ReadWriteSubTree)
             If Not VariablesKey Is Nothing Then
-                RemoveTrusted = False
+                RemoveFolder = False
                 Dim TrustedNode As String = CStr(VariablesKey.GetValue("TRUSTEDPATHS"))
                 Dim TrustedItems As String() = Split(TrustedNode, ";", , CompareMethod.Text)
                 Dim CurrentPath As String
@@ -341,7 +341,7 @@ Public Module ConfigForAcad
                 Dim NewNode As String = ""
                 For Each CurrentPath In TrustedItems
                     If CurrentPath = folder Then
-                        RemoveTrusted = True
+                        RemoveFolder = True
                     Else
                         If Not CurrentPath = "" Then
                             If NewNode = "" Then
@@ -352,7 +352,7 @@ Public Module ConfigForAcad
                         End If
                     End If
                 Next
-                If RemoveTrusted Then
+                If RemoveFolder Then
                     VariablesKey.SetValue("TRUSTEDPATHS", NewNode)
                 End If
 
@@ -368,26 +368,26 @@ Public Module ConfigForAcad
         Dim Profiles As String() = Registry.CurrentUser.OpenSubKey(String.Concat(AppPath, "\\Profiles")).GetSubKeyNames
 
         Dim CurrentProfile As String
-        Dim VariablesKey As RegistryKey
-        Dim AllowTrusted As Boolean
+        Dim GeneralKey As RegistryKey
+        Dim FolderListed As Boolean
 
         For Each CurrentProfile In Profiles
-            VariablesKey = Registry.CurrentUser.OpenSubKey(String.Concat(AppPath, "\\Profiles\\", CurrentProfile, "\\General"), RegistryKeyPermissionCheck.ReadWriteSubTree)
-            If Not VariablesKey Is Nothing Then
-                AllowTrusted = False
-                Dim SearchNode As String = CStr(VariablesKey.GetValue("ACAD"))
+            GeneralKey = Registry.CurrentUser.OpenSubKey(String.Concat(AppPath, "\\Profiles\\", CurrentProfile, "\\General"), RegistryKeyPermissionCheck.ReadWriteSubTree)
+            If Not GeneralKey Is Nothing Then
+                FolderListed = False
+                Dim SearchNode As String = CStr(GeneralKey.GetValue("ACAD"))
                 Dim SearchItems As String() = Split(SearchNode, ";", , CompareMethod.Text)
                 Dim CurrentPath As String
                 For Each CurrentPath In SearchItems
-                    If CurrentPath = folder Then AllowTrusted = True
+                    If CurrentPath = folder Then FolderListed = True
                 Next
 
                 ' Appends only when the folder is not already on the ACAD search path, so repeated
                 ' runs add no duplicates.
-                If Not AllowTrusted Then
+                If Not FolderListed Then
                     If Right(SearchNode, 1) <> ";" Then SearchNode = SearchNode & ";"
                     SearchNode = SearchNode & folder
-                    VariablesKey.SetValue("ACAD", SearchNode)
+                    GeneralKey.SetValue("ACAD", SearchNode)
                 End If
 
             End If
@@ -401,20 +401,20 @@ Public Module ConfigForAcad
         Dim Profiles As String() = Registry.CurrentUser.OpenSubKey(String.Concat(AppPath, "\\Profiles")).GetSubKeyNames
 
         Dim CurrentProfile As String
-        Dim VariablesKey As RegistryKey
-        Dim RemoveTrusted As Boolean
+        Dim GeneralKey As RegistryKey
+        Dim RemoveFolder As Boolean
 
         For Each CurrentProfile In Profiles
-            VariablesKey = Registry.CurrentUser.OpenSubKey(String.Concat(AppPath, "\\Profiles\\", CurrentProfile, "\\General"), RegistryKeyPermissionCheck.ReadWriteSubTree)
-            If Not VariablesKey Is Nothing Then
-                RemoveTrusted = False
-                Dim SearchNode As String = CStr(VariablesKey.GetValue("ACAD"))
+            GeneralKey = Registry.CurrentUser.OpenSubKey(String.Concat(AppPath, "\\Profiles\\", CurrentProfile, "\\General"), RegistryKeyPermissionCheck.ReadWriteSubTree)
+            If Not GeneralKey Is Nothing Then
+                RemoveFolder = False
+                Dim SearchNode As String = CStr(GeneralKey.GetValue("ACAD"))
                 Dim SearchItems As String() = Split(SearchNode, ";", , CompareMethod.Text)
                 Dim CurrentPath As String
                 Dim NewNode As String = ""
                 For Each CurrentPath In SearchItems
                     If CurrentPath = folder Then
-                        RemoveTrusted = True
+                        RemoveFolder = True
                     Else
                         If Not CurrentPath = "" Then
                             If NewNode = "" Then
@@ -425,8 +425,8 @@ Public Module ConfigForAcad
                         End If
                     End If
                 Next
-                If RemoveTrusted Then
-                    VariablesKey.SetValue("ACAD", NewNode)
+                If RemoveFolder Then
+                    GeneralKey.SetValue("ACAD", NewNode)
                 End If
 
             End If
@@ -441,15 +441,15 @@ Public Module ConfigForAcad
         Dim Profiles As String() = Registry.CurrentUser.OpenSubKey(String.Concat(AppPath, "\\Profiles")).GetSubKeyNames
 
         Dim CurrentProfile As String
-        Dim VariablesKey As RegistryKey
+        Dim GeneralKey As RegistryKey
 
         For Each CurrentProfile In Profiles
 
-            VariablesKey = Registry.CurrentUser.OpenSubKey(String.Concat(AppPath, "\\Profiles\\", CurrentProfile, "\\General"), RegistryKeyPermissionCheck.ReadWriteSubTree)
+            GeneralKey = Registry.CurrentUser.OpenSubKey(String.Concat(AppPath, "\\Profiles\\", CurrentProfile, "\\General"), RegistryKeyPermissionCheck.ReadWriteSubTree)
 
-            If Not VariablesKey Is Nothing Then
+            If Not GeneralKey Is Nothing Then
 
-                Dim pstyleinstall As String = CStr(VariablesKey.GetValue("PrinterStyleSheetDir"))
+                Dim pstyleinstall As String = CStr(GeneralKey.GetValue("PrinterStyleSheetDir"))
                 ' PrinterStyleSheetDir can hold several folders separated by ";"; each one that
                 ' exists gets a copy.
                 Dim psdirs As String() = Split(pstyleinstall, ";", , CompareMethod.Text)
@@ -481,15 +481,15 @@ Public Module ConfigForAcad
         Dim Profiles As String() = Registry.CurrentUser.OpenSubKey(String.Concat(AppPath, "\\Profiles")).GetSubKeyNames
 
         Dim CurrentProfile As String
-        Dim VariablesKey As RegistryKey
+        Dim GeneralKey As RegistryKey
 
         For Each CurrentProfile In Profiles
 
-            VariablesKey = Registry.CurrentUser.OpenSubKey(String.Concat(AppPath, "\\Profiles\\", CurrentProfile, "\\General"), RegistryKeyPermissionCheck.ReadWriteSubTree)
+            GeneralKey = Registry.CurrentUser.OpenSubKey(String.Concat(AppPath, "\\Profiles\\", CurrentProfile, "\\General"), RegistryKeyPermissionCheck.ReadWriteSubTree)
 
-            If Not VariablesKey Is Nothing Then
+            If Not GeneralKey Is Nothing Then
 
-                Dim pstyleinstall As String = CStr(VariablesKey.GetValue("PrinterStyleSheetDir"))
+                Dim pstyleinstall As String = CStr(GeneralKey.GetValue("PrinterStyleSheetDir"))
                 Dim psdirs As String() = Split(pstyleinstall, ";", , CompareMethod.Text)
 
                 For Each pstyledir As String In psdirs
