@@ -47,8 +47,8 @@ Public Class RegistryFuncs
                     lpData = New String(Chr(0), 1024)
                     lpcbData = 1024
 
-                    ' &H80000002 is HKEY_LOCAL_MACHINE; &H20219 is KEY_READ plus KEY_WOW64_32KEY.
-                    If RegOpenKeyEx(&H80000002, "Software\\" & pSubKey, 0&, &H20219%, hKey) = 0 Then
+                    ' &H20219 is KEY_READ plus KEY_WOW64_32KEY.
+                    If RegOpenKeyEx(RegistryHive.LocalMachine, "Software\\" & pSubKey, 0&, &H20219%, hKey) = 0 Then
                         If hKey Then
                             If RegQueryValueEx(hKey, pValuename, 0&, 0&, lpData, lpcbData) = 0 Then
                                 ret = Microsoft.VisualBasic.Left$(lpData, InStr(lpData, Chr(0)) - 1)
